@@ -10,7 +10,7 @@ Public Partial Class MainForm
     Public PuertoAbierto5 As String
     Public PuertoAbierto6 As String
     Public PuertoArduino As String
-    Public ComActivos(15) As Integer
+    Public ComActivos(16) As Integer
     Public NombreFirmware As String
     Public i, x As Integer
 
@@ -62,7 +62,7 @@ Public Partial Class MainForm
 
         Next
         ' ComVolante is set only when a port answered with the device name.
-        If ComVolante <> 0 Then
+        If ComVolante <> "" Then
             cmbsel.Text = ComVolante
         Else
             TextLog.Text = TextLog.Text & "Device not found, select COM port manually." & vbCrLf
@@ -78,7 +78,8 @@ Public Partial Class MainForm
             Exit Sub
         End If
 
-        For Each puerto As String In My.Computer.Ports.SerialPortNames
+        Dim puertosAntes = My.Computer.Ports.SerialPortNames
+        For Each puerto As String In puertosAntes
             If PuertoAbierto1 = "" Then
                 PuertoAbierto1 = puerto
             ElseIf PuertoAbierto2 = "" Then
@@ -102,32 +103,47 @@ Public Partial Class MainForm
         PuertoAbierto5 = ""
         PuertoAbierto6 = ""
         ' Opening and closing at 1200 baud signals the board to reset into its bootloader. The
-        ' second wait gives the bootloader port time to appear.
+        ' second wait, repeated for up to ten seconds, gives the bootloader port time to appear.
         serialReset.PortName = cmbsel.Text
         TextLog.Text = TextLog.Text & "Port reset " & cmbsel.Text & vbCrLf
-        serialReset.Open()
+        Try
+            serialReset.Open()
+        Catch ex As Exception
+            TextLog.Text = TextLog.Text & ex.Message & vbCrLf
+            TutoLabel.Text = "Port " & cmbsel.Text & " can not be opened, select another COM port."
+            Exit Sub
+        End Try
         System.Threading.Thread.Sleep(1000)
         serialReset.Close()
-        System.Threading.Thread.Sleep(1000)
-
-        For Each puerto As String In My.Computer.Ports.SerialPortNames
-            If PuertoAbierto1 = "" Then
-                PuertoAbierto1 = puerto
-            ElseIf PuertoAbierto2 = "" Then
-                PuertoAbierto2 = puerto
-            ElseIf PuertoAbierto3 = "" Then
-                PuertoAbierto3 = puerto
-            ElseIf PuertoAbierto4 = "" Then
-                PuertoAbierto4 = puerto
-            ElseIf PuertoAbierto5 = "" Then
-                PuertoAbierto5 = puerto
-            ElseIf PuertoAbierto6 = "" Then
-                PuertoAbierto6 = puerto
-            End If
-        Next
+        Dim espera As Integer = 0
+        ' Only ports that were not listed before the reset are recorded.
+        Do
+            System.Threading.Thread.Sleep(1000)
+            espera += 1
+            For Each puerto As String In My.Computer.Ports.SerialPortNames
+                If puertosAntes.Contains(puerto) Then Continue For
+                If PuertoAbierto1 = "" Then
+                    PuertoAbierto1 = puerto
+                ElseIf PuertoAbierto2 = "" Then
+                    PuertoAbierto2 = puerto
+                ElseIf PuertoAbierto3 = "" Then
+                    PuertoAbierto3 = puerto
+                ElseIf PuertoAbierto4 = "" Then
+                    PuertoAbierto4 = puerto
+                ElseIf PuertoAbierto5 = "" Then
+                    PuertoAbierto5 = puerto
+                ElseIf PuertoAbierto6 = "" Then
+                    PuertoAbierto6 = puerto
+                End If
+            Next
+        Loop While PuertoAbierto1 = "" AndAlso espera < 10
         TextLog.Text = TextLog.Text & "Found ports " & PuertoAbierto1 & " " & PuertoAbierto2 & " " & PuertoAbierto3 & " " & PuertoAbierto4 & " " & PuertoAbierto5 & " " & PuertoAbierto6 & vbCrLf
-        ' Takes the last filled slot, assuming the bootloader port is listed after the existing
-        ' ones. Only the first six ports are recorded.
+        If PuertoAbierto1 = "" Then
+            TutoLabel.Text = "Bootloader port not found, push upload to try again."
+            Exit Sub
+        End If
+        ' Takes the last filled slot, the last new port listed. Only the first six new ports are
+        ' recorded.
         If (PuertoAbierto6 <> "") Then
             PuertoArduino = PuertoAbierto6
         ElseIf PuertoAbierto5 <> "" Then

@@ -1,11 +1,11 @@
 #!/usr/bin/env python3
 """Stand-in for the device: plays it on a pseudo-terminal linked under a port name.
 
-Usage: device.py PORT NAME FIRMWARE [BOOTLOADER_PORT]
+Usage: device.py PORT NAME FIRMWARE [BOOTLOADER_PORT [DELAY]]
 It answers the line "iID" with NAME and "iFW" with FIRMWARE, with no line ending. A program that
 opens PORT at 1200 baud and closes it resets it into its AVR109 bootloader on BOOTLOADER_PORT
-(/dev/ttyACM0 if not given), which keeps a 32 KiB flash; on E it leaves the bootloader, prints the
-flash bytes that were written, and ends."""
+(/dev/ttyACM0 if not given), DELAY seconds later (none if not given), which keeps a 32 KiB flash;
+on E it leaves the bootloader, prints the flash bytes that were written, and ends."""
 import os
 import pty
 import sys
@@ -101,4 +101,5 @@ def bootloader(link):
 
 if __name__ == "__main__":
     device(*sys.argv[1:4])
+    time.sleep(float(sys.argv[5]) if len(sys.argv) > 5 else 0)
     bootloader(sys.argv[4] if len(sys.argv) > 4 else "/dev/ttyACM0")

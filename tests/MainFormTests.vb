@@ -10,10 +10,13 @@ Public Class MainFormTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If device IsNot Nothing AndAlso Not device.HasExited Then device.Kill()
+        For n = 10 To 15
+            IO.File.Delete("/dev/ttyUSB" & n)
+        Next
     End Sub
 
-    Private Sub StartDevice(name As String)
-        Dim info As New ProcessStartInfo("device.py", "COM3 " & name & " 1.00")
+    Private Sub StartDevice(name As String, Optional bootloader As String = "")
+        Dim info As New ProcessStartInfo("device.py", "COM3 " & name & " 1.00 " & bootloader)
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
         device = Process.Start(info)
@@ -56,17 +59,24 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
-    Public Sub UploadWithNoPortSelectedAsksForOne()
+    Public Sub UploadWithNoPortOrAPortThatDoesNotOpenAsksForAnother()
         Using form As New MainForm()
             form.ButtonUploadClick(Nothing, EventArgs.Empty)
             Assert.Equal("Please select a COM port.", form.Controls("TutoLabel").Text)
             Assert.DoesNotContain("Port reset", form.Controls("TextLog").Text)
+            form.Controls("cmbsel").Text = "COM3"
+            form.ButtonUploadClick(Nothing, EventArgs.Empty)
+            Assert.Equal("Port COM3 can not be opened, select another COM port.", form.Controls("TutoLabel").Text)
         End Using
     End Sub
 
     <Fact>
     Public Sub UploadFlashesTheFirmwareFileIntoTheDevice()
-        StartDevice("TOMY-D2P43")
+        ' Six other ports are listed, and the bootloader port appears two seconds after the reset.
+        For n = 10 To 15
+            IO.File.Create("/dev/ttyUSB" & n).Close()
+        Next
+        StartDevice("TOMY-D2P43", "/dev/ttyACM0 2")
         Using form As New MainForm()
             form.ButtonUploadClick(Nothing, EventArgs.Empty)
             Assert.True(device.WaitForExit(60000))
